@@ -7,7 +7,6 @@ Module Program
     Sub Main(ByVal Args() As String)
         SharedState.Objects = New List(Of MapObject)
         For Each Line As String In IO.File.ReadAllLines(Args(0))
-            If Line = "" Then Continue For
             Dim Fields() As String = Line.Split(";"c)
             Dim MapObj As New MapObject
             MapObj.Weapon_Name = If(Fields(0) = "", Nothing, Fields(0))
