@@ -1,5 +1,5 @@
 Public Class frmWeapons
-    Private m_Pen_Black_Rectangle, m_Pen_Green_Vertical, m_Pen_Green_Horizontal As Pen
+    Private m_Pen_Rect_Mark, m_Pen_Grid, m_Pen_Grid_Selected As Pen
     Private m_Brush_Rectangle As Brush
 
     Private m_Wall_Sizes() As Point
@@ -18,7 +18,7 @@ Public Class frmWeapons
     ''' <summary>
     ''' Index into m_Editor_Grid; the key handlers keep it between 0 and its upper bound.
     ''' </summary>
-    Private m_Selected_Vertical As Integer
+    Private m_Selected_Grid_Index As Integer
     ''' <summary>
     ''' Each point is one guide: a vertical line at X and a horizontal line at Y.
     ''' </summary>
@@ -28,7 +28,7 @@ Public Class frmWeapons
     ''' When True, digit keys toggle layers on top of the current mask instead of showing a single
     ''' layer.
     ''' </summary>
-    Private m_Add_Positions As Boolean
+    Private m_Add_Layers As Boolean
     Private m_Selected_Layer As Integer
     Private m_Selected_Weapon As List(Of MapObject)
 
@@ -41,14 +41,14 @@ Public Class frmWeapons
 
     Private Sub frmWeapons_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' GDI-OBJEKTE FÜR DAS FORMULAR ERSTELLEN.
-        m_Pen_Black_Rectangle = New Pen(Color.Red)
-        m_Pen_Black_Rectangle.DashStyle = Drawing2D.DashStyle.Dot
+        m_Pen_Rect_Mark = New Pen(Color.Red)
+        m_Pen_Rect_Mark.DashStyle = Drawing2D.DashStyle.Dot
 
-        m_Pen_Green_Vertical = New Pen(Color.Green)
-        m_Pen_Green_Vertical.DashStyle = Drawing2D.DashStyle.Dash
+        m_Pen_Grid = New Pen(Color.Green)
+        m_Pen_Grid.DashStyle = Drawing2D.DashStyle.Dash
 
-        m_Pen_Green_Horizontal = New Pen(Color.GreenYellow)
-        m_Pen_Green_Horizontal.DashStyle = Drawing2D.DashStyle.Dash
+        m_Pen_Grid_Selected = New Pen(Color.GreenYellow)
+        m_Pen_Grid_Selected.DashStyle = Drawing2D.DashStyle.Dash
 
         m_Brush_Rectangle = New SolidBrush(Color.FromArgb(64, Color.Red))
 
@@ -59,9 +59,9 @@ Public Class frmWeapons
 
         ' Eigenschaften def.
         m_Show_Grid = True
-        m_Selected_Vertical = 0
+        m_Selected_Grid_Index = 0
         m_Editor_Grid = {New Point(8, 8)}
-        m_Add_Positions = False
+        m_Add_Layers = False
         ' Low ten bits of the mask; may hold several layers, not just one.
         m_Selected_Layer = (SharedState.LayerMask And &H3FF)  ' 0x3FF = 1023
 
@@ -116,10 +116,10 @@ Public Class frmWeapons
                 Dim Pen As Pen
                 ' The selected guide is highlighted only while nothing is selected, since arrow
                 ' keys then move that guide instead of objects.
-                If I = m_Selected_Vertical And m_Selected_Weapon.Count = 0 Then
-                    Pen = Me.m_Pen_Green_Horizontal
+                If I = m_Selected_Grid_Index And m_Selected_Weapon.Count = 0 Then
+                    Pen = Me.m_Pen_Grid_Selected
                 Else
-                    Pen = Me.m_Pen_Green_Vertical
+                    Pen = Me.m_Pen_Grid
                 End If
                 e.Graphics.DrawLine(Pen, Me.m_Editor_Grid(I).X, 0, Me.m_Editor_Grid(I).X, Me.ClientRectangle.Height)
                 e.Graphics.DrawLine(Pen, 0, Me.m_Editor_Grid(I).Y, Me.ClientRectangle.Width, Me.m_Editor_Grid(I).Y)
@@ -146,7 +146,7 @@ Public Class frmWeapons
             End If
             m_Rect_Mark.Width = Math.Abs(m_X_Pos - m_X_Last_Pos)
             m_Rect_Mark.Height = Math.Abs(m_Y_Pos - m_Y_Last_Pos)
-            e.Graphics.DrawRectangle(Me.m_Pen_Black_Rectangle, m_Rect_Mark)
+            e.Graphics.DrawRectangle(Me.m_Pen_Rect_Mark, m_Rect_Mark)
         End If
     End Sub
 
@@ -154,7 +154,7 @@ Public Class frmWeapons
         If e.KeyCode >= System.Windows.Forms.Keys.D0 And e.KeyCode <= System.Windows.Forms.Keys.D9 Then
             ' D0 maps to bit 0 and D9 to bit 9; key D3 gives 8.
             m_Selected_Layer = 1 << (e.KeyCode - System.Windows.Forms.Keys.D0)
-            If Not m_Add_Positions Then
+            If Not m_Add_Layers Then
                 ' Not &H3FF Or the layer keeps bits 10 and up plus the chosen layer bit, and
                 ' clears the other layer bits. With the Xor below, mask 3 and key D2 give 4, so
                 ' only layer 2 is shown; mask 3 and key D1 give 0.
@@ -167,10 +167,10 @@ Public Class frmWeapons
                 m_Selected_Weapon.Clear()
             End If
         ElseIf e.KeyCode = Keys.G Then
-            m_Add_Positions = Not m_Add_Positions
+            m_Add_Layers = Not m_Add_Layers
             ' Leaving add mode keeps, of the ten layer bits, only those in m_Selected_Layer. That
             ' value can hold several bits while it still comes from Load.
-            If Not m_Add_Positions Then
+            If Not m_Add_Layers Then
                 If m_Selected_Layer = 0 Then
                     SharedState.LayerMask = SharedState.LayerMask And Not &H3FF
                 Else
@@ -195,34 +195,34 @@ Public Class frmWeapons
             m_Show_Grid = Not m_Show_Grid
         ElseIf e.KeyCode = Keys.Insert Then
             ' The new guide is appended at (8, 8) and becomes the selected one.
-            m_Selected_Vertical = m_Editor_Grid.Length
-            ReDim Preserve m_Editor_Grid(m_Selected_Vertical)
-            m_Editor_Grid(m_Selected_Vertical) = New Point(8, 8)
+            m_Selected_Grid_Index = m_Editor_Grid.Length
+            ReDim Preserve m_Editor_Grid(m_Selected_Grid_Index)
+            m_Editor_Grid(m_Selected_Grid_Index) = New Point(8, 8)
         ElseIf e.KeyCode = Keys.Delete Then
             ' The last remaining guide is never deleted, so m_Editor_Grid always has at least one
             ' entry.
             If m_Editor_Grid.Length > 1 Then
                 ' Deleting the last entry moves the selection back one. Otherwise later entries
                 ' shift down and the selection lands on the next guide.
-                If m_Selected_Vertical = m_Editor_Grid.GetUpperBound(0) Then
-                    m_Selected_Vertical -= 1
-                    ReDim Preserve m_Editor_Grid(m_Selected_Vertical)
+                If m_Selected_Grid_Index = m_Editor_Grid.GetUpperBound(0) Then
+                    m_Selected_Grid_Index -= 1
+                    ReDim Preserve m_Editor_Grid(m_Selected_Grid_Index)
                 Else
-                    For I = m_Selected_Vertical To m_Editor_Grid.GetUpperBound(0) - 1
+                    For I = m_Selected_Grid_Index To m_Editor_Grid.GetUpperBound(0) - 1
                         m_Editor_Grid(I) = m_Editor_Grid(I + 1)
                     Next
                     ReDim Preserve m_Editor_Grid(m_Editor_Grid.GetUpperBound(0) - 1)
                 End If
             End If
         ElseIf e.KeyCode = Keys.PageUp Then
-            m_Selected_Vertical += 1
-            If m_Selected_Vertical > m_Editor_Grid.GetUpperBound(0) Then
-                m_Selected_Vertical = m_Editor_Grid.GetUpperBound(0)
+            m_Selected_Grid_Index += 1
+            If m_Selected_Grid_Index > m_Editor_Grid.GetUpperBound(0) Then
+                m_Selected_Grid_Index = m_Editor_Grid.GetUpperBound(0)
             End If
         ElseIf e.KeyCode = Keys.PageDown Then
-            m_Selected_Vertical -= 1
-            If m_Selected_Vertical < 0 Then
-                m_Selected_Vertical = 0
+            m_Selected_Grid_Index -= 1
+            If m_Selected_Grid_Index < 0 Then
+                m_Selected_Grid_Index = 0
             End If
         ElseIf m_Selected_Weapon.Count > 0 Then
             If e.KeyCode = Keys.Up Then
@@ -249,13 +249,13 @@ Public Class frmWeapons
             If e.KeyCode = Keys.Up Then
                 ' Point is a structure, but an array element is a variable, so this changes the
                 ' stored guide in place.
-                m_Editor_Grid(m_Selected_Vertical).Y -= 1
+                m_Editor_Grid(m_Selected_Grid_Index).Y -= 1
             ElseIf e.KeyCode = Keys.Down Then
-                m_Editor_Grid(m_Selected_Vertical).Y += 1
+                m_Editor_Grid(m_Selected_Grid_Index).Y += 1
             ElseIf e.KeyCode = Keys.Left Then
-                m_Editor_Grid(m_Selected_Vertical).X -= 1
+                m_Editor_Grid(m_Selected_Grid_Index).X -= 1
             ElseIf e.KeyCode = Keys.Right Then
-                m_Editor_Grid(m_Selected_Vertical).X += 1
+                m_Editor_Grid(m_Selected_Grid_Index).X += 1
             Else
                 Return
             End If
@@ -323,7 +323,7 @@ Public Class frmWeapons
             ' MouseUp.
             m_Rect_Mark = Rectangle.Empty
         ElseIf e.Button = MouseButtons.Right Then
-            With Me.m_Editor_Grid(m_Selected_Vertical)
+            With Me.m_Editor_Grid(m_Selected_Grid_Index)
                 .X = e.X
                 .Y = e.Y
             End With
@@ -367,7 +367,7 @@ Public Class frmWeapons
                     Me.Refresh()
                 End If
             ElseIf e.Button = MouseButtons.Right Then
-                With Me.m_Editor_Grid(m_Selected_Vertical)
+                With Me.m_Editor_Grid(m_Selected_Grid_Index)
                     .X = e.X
                     .Y = e.Y
                 End With
