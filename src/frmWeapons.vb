@@ -63,7 +63,7 @@ Public Class frmWeapons
         m_Editor_Grid = {New Point(8, 8)}
         m_Add_Layers = False
         ' Low ten bits of the mask; may hold several layers, not just one.
-        m_Selected_Layer = (SharedState.LayerMask And &H3FF)  ' 0x3FF = 1023
+        m_Selected_Layer = SharedState.LayerMask And &H3FF
 
         ' Liste der ausgewählten Waffen:
         m_Selected_Weapon = New List(Of MapObject)
